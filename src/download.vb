@@ -22,7 +22,7 @@ Public Class download
             ' builds the header, 4 writes the records, 5 closes the file.
             e = 1
             ' stiahnut ciselnik
-            Dim endpointAddress As EndpointAddress = New EndpointAddress("https://www.svs.edu.sk/subory/ciselniky.svc")
+            Dim endpointAddress As EndpointAddress = New EndpointAddress(If(Environment.GetEnvironmentVariable("PROFDL_CISELNIKY_URL"), "https://www.svs.edu.sk/subory/ciselniky.svc"))
             Dim b As BasicHttpBinding = New BasicHttpBinding
             b.Name = "Dlbinding"
             b.CloseTimeout = TimeSpan.FromMinutes(1)
@@ -145,7 +145,7 @@ Public Class download
         Try
 
             e = 1
-            Dim endpointAddress As EndpointAddress = New EndpointAddress("https://testovanie9.iedu.sk/getresult.svc")
+            Dim endpointAddress As EndpointAddress = New EndpointAddress(If(Environment.GetEnvironmentVariable("PROFDL_VYSLEDKY_URL"), "https://testovanie9.iedu.sk/getresult.svc"))
             Dim b As BasicHttpBinding = New BasicHttpBinding
             b.Name = "Dlbinding"
             b.CloseTimeout = TimeSpan.FromMinutes(1)
@@ -232,7 +232,7 @@ Public Class download
         Try
 
             e = 1
-            Dim endpointAddress As EndpointAddress = New EndpointAddress("https://testovanie9.iedu.sk/getresult.svc")
+            Dim endpointAddress As EndpointAddress = New EndpointAddress(If(Environment.GetEnvironmentVariable("PROFDL_VYSLEDKY_URL"), "https://testovanie9.iedu.sk/getresult.svc"))
             Dim b As BasicHttpBinding = New BasicHttpBinding
             b.Name = "Dlbinding"
             b.CloseTimeout = TimeSpan.FromMinutes(1)

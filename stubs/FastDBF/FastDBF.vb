@@ -37,10 +37,7 @@ Namespace SocialExplorer.IO.FastDBF
         End Sub
 
         ''' <summary>The value of field index, counting from 0 in the order the fields were added.</summary>
-        Public Property Item(index As Integer) As String
-            Get
-                Return Values(index)
-            End Get
+        Public WriteOnly Property Item(index As Integer) As String
             Set(value As String)
                 Values(index) = value
             End Set

@@ -39,6 +39,7 @@ Public Class download
 
             Dim clientCiselniky As ProfDL.ciselniky.IciselnikyClient = New ProfDL.ciselniky.IciselnikyClient(basicHttpsBinding, endpointAddress)
             Dim dcis As DataSet = clientCiselniky.GetCiselnik(id, h)
+            clientCiselniky.Close()
             e = 2
             Dim polecis As String
             polecis = ""
@@ -116,7 +117,7 @@ Public Class download
                 For c As Integer = 0 To dcis.Tables(0).Columns.Count - 1
                     If c <> polei Then
                         ' Every value is written as text. A DBNull value gives an empty string.
-                        hrecord.Item(veta1) = dcis.Tables(0).Rows.Item(rzaznamov).Item(c).ToString
+                        hrecord.Item(veta1) = Convert.ToString(dcis.Tables(0).Rows.Item(rzaznamov).Item(c), System.Globalization.CultureInfo.InvariantCulture)
                         veta1 = veta1 + 1
                     End If
                 Next
@@ -158,6 +159,7 @@ Public Class download
 
             Dim clientGetList As ProfDL.vysledky.GetResultClient = New ProfDL.vysledky.GetResultClient(basicHttpsBinding, endpointAddress)
             Dim dprihla As DataSet = clientGetList.GetList(zs, crc32, h)
+            clientGetList.Close()
             e = 2
             Dim poletab As String
             poletab = ""
@@ -205,7 +207,7 @@ Public Class download
                 Dim veta1 As Integer
                 veta1 = 0
                 For c As Integer = 0 To dprihla.Tables(0).Columns.Count - 1
-                    hrecord.Item(veta1) = dprihla.Tables(0).Rows.Item(rzaznamov).Item(c).ToString
+                    hrecord.Item(veta1) = Convert.ToString(dprihla.Tables(0).Rows.Item(rzaznamov).Item(c), System.Globalization.CultureInfo.InvariantCulture)
                     veta1 = veta1 + 1
                 Next
                 ftab.Write(hrecord, True)
@@ -245,6 +247,7 @@ Public Class download
 
             Dim clientGetList As ProfDL.vysledky.GetResultClient = New ProfDL.vysledky.GetResultClient(basicHttpsBinding, endpointAddress)
             Dim dprihla As DataSet = clientGetList.GetListSS(ss, hash, rc, h)
+            clientGetList.Close()
             e = 2
             Dim poletab As String
             poletab = ""
@@ -283,7 +286,7 @@ Public Class download
                 Dim veta1 As Integer
                 veta1 = 0
                 For c As Integer = 0 To dprihla.Tables(0).Columns.Count - 1
-                    hrecord.Item(veta1) = dprihla.Tables(0).Rows.Item(rzaznamov).Item(c).ToString
+                    hrecord.Item(veta1) = Convert.ToString(dprihla.Tables(0).Rows.Item(rzaznamov).Item(c), System.Globalization.CultureInfo.InvariantCulture)
                     veta1 = veta1 + 1
                 Next
                 ftab.Write(hrecord, True)

@@ -70,7 +70,7 @@ Namespace SocialExplorer.IO.FastDBF
                 Dim column As DbfColumn = Header.Columns(i)
                 Dim text As String = If(record.Values(i), "")
                 If column.ColumnType = DbfColumn.DbfColumnType.Number AndAlso text.Trim <> "" Then
-                    text = Decimal.Parse(text, NumberStyles.Number).ToString("F" & column.DecimalCount, CultureInfo.InvariantCulture)
+                    text = Decimal.Parse(text, NumberStyles.Float, CultureInfo.InvariantCulture).ToString("F" & column.DecimalCount, CultureInfo.InvariantCulture)
                     If text.Length > column.Length Then Throw New OverflowException(text & " does not fit " & column.Name)
                     text = text.PadLeft(column.Length)
                 End If

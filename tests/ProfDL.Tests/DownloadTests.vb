@@ -1,3 +1,4 @@
+Imports System.Globalization
 Imports System.IO
 Imports Xunit
 
@@ -12,6 +13,17 @@ Public Class DownloadTests
         Directory.Delete(folder, True)
     End Sub
 
+    ''' <summary>Runs job on this thread under culture, as on a machine with those regional settings.</summary>
+    Private Shared Function RunIn(culture As String, job As Func(Of Integer)) As Integer
+        Dim before As CultureInfo = CultureInfo.CurrentCulture
+        CultureInfo.CurrentCulture = New CultureInfo(culture)
+        Try
+            Return job()
+        Finally
+            CultureInfo.CurrentCulture = before
+        End Try
+    End Function
+
     <Fact>
     Public Sub GetFileWritesCodeListWithoutIdColumn()
         Assert.Equal(0, jobs.GetFile(1, "h", folder))
@@ -21,31 +33,33 @@ Public Class DownloadTests
         Assert.Equal({"6317", "Obchodná akadémia", "60", "64"}, table.Records(1))
     End Sub
 
-    <Fact>
-    Public Sub GetListWritesTheAskedSchoolsResults()
-        Assert.Equal(0, jobs.GetList("100", "crc", "h", folder))
+    <Theory, InlineData("en-US"), InlineData("sk-SK")>
+    Public Sub GetListWritesTheAskedSchoolsResults(culture As String)
+        Assert.Equal(0, RunIn(culture, Function() jobs.GetList("100", "crc", "h", folder)))
         Dim table As New DbfTable(Path.Combine(folder, "testovanie.dbf"))
         Assert.Equal({"ID C6.0", "skola C6.0", "meno C20.0", "z1 N3.0", "monitor1 N6.2"}, table.Fields)
         Assert.Equal(2, table.Records.Count)
         Assert.Equal({"Z1", "100", "Žofia Kôšová", "25", "83.33"}, table.Records(0))
     End Sub
 
-    <Fact>
-    Public Sub GetListSSWritesDecimalsAsSixWithTwoDecimals()
-        Assert.Equal(0, jobs.GetListSS("300", "hash", "rc", "h", folder))
+    <Theory, InlineData("en-US"), InlineData("sk-SK")>
+    Public Sub GetListSSWritesDecimalsAsSixWithTwoDecimals(culture As String)
+        Assert.Equal(0, RunIn(culture, Function() jobs.GetListSS("300", "hash", "rc", "h", folder)))
         Dim table As New DbfTable(Path.Combine(folder, "testovanie.dbf"))
         Assert.Equal({"ID C6.0", "skola C6.0", "meno C20.0", "sj N6.2", "mat N6.2"}, table.Fields)
         Assert.Equal({"S1", "300", "Ľubica Hrčková", "71.50", "64.25"}, Assert.Single(table.Records))
     End Sub
 
     <Theory>
-    <InlineData(2, "cis_odb.dbf", "nazov C20.0")>
-    <InlineData(3, "cis_zs.dbf", "nazov C20.0")>
-    <InlineData(4, "cis_stat.dbf", "nazov C20.0")>
-    <InlineData(5, "cis_ss.dbf", "nazov C20.0 triedy N5.2")>
-    Public Sub GetFileNamesEachCodeListAndLeavesOutItsId(id As Integer, file As String, fields As String)
-        Assert.Equal(0, jobs.GetFile(id, "h", folder))
-        Assert.Equal(fields, String.Join(" ", New DbfTable(Path.Combine(folder, file)).Fields))
+    <InlineData(2, "cis_odb.dbf", "nazov C20.0", "Ekonomika")>
+    <InlineData(3, "cis_zs.dbf", "nazov C20.0", "ZŠ Žilina")>
+    <InlineData(4, "cis_stat.dbf", "nazov C20.0", "Slovensko")>
+    <InlineData(5, "cis_ss.dbf", "nazov C20.0 triedy N5.2", "SOŠ Košice 2.50")>
+    Public Sub GetFileNamesEachCodeListAndLeavesOutItsId(id As Integer, file As String, fields As String, first As String)
+        Assert.Equal(0, RunIn("sk-SK", Function() jobs.GetFile(id, "h", folder)))
+        Dim table As New DbfTable(Path.Combine(folder, file))
+        Assert.Equal(fields, String.Join(" ", table.Fields))
+        Assert.Equal(first, String.Join(" ", table.Records(0)))
     End Sub
 
     <Fact>

@@ -32,12 +32,11 @@ Public Class download
             ' A reply over 5,000,000 bytes fails in step 1. ReceiveTimeout lets a slow reply run
             ' for up to 10 minutes.
             b.MaxReceivedMessageSize = 5000000
-            Dim basicHttpsBinding As BasicHttpBinding = b
             ' Transport security only works with an https address. Keep the two in step when the
             ' address changes.
-            basicHttpsBinding.Security.Mode = BasicHttpSecurityMode.Transport
+            b.Security.Mode = BasicHttpSecurityMode.Transport
 
-            Dim clientCiselniky As ProfDL.ciselniky.IciselnikyClient = New ProfDL.ciselniky.IciselnikyClient(basicHttpsBinding, endpointAddress)
+            Dim clientCiselniky As ProfDL.ciselniky.IciselnikyClient = New ProfDL.ciselniky.IciselnikyClient(b, endpointAddress)
             Dim dcis As DataSet = clientCiselniky.GetCiselnik(id, h)
             clientCiselniky.Close()
             e = 2
@@ -154,10 +153,9 @@ Public Class download
             b.ReceiveTimeout = TimeSpan.FromMinutes(10)
             b.SendTimeout = TimeSpan.FromMinutes(1)
             b.MaxReceivedMessageSize = 5000000
-            Dim basicHttpsBinding As BasicHttpBinding = b
-            basicHttpsBinding.Security.Mode = BasicHttpSecurityMode.Transport
+            b.Security.Mode = BasicHttpSecurityMode.Transport
 
-            Dim clientGetList As ProfDL.vysledky.GetResultClient = New ProfDL.vysledky.GetResultClient(basicHttpsBinding, endpointAddress)
+            Dim clientGetList As ProfDL.vysledky.GetResultClient = New ProfDL.vysledky.GetResultClient(b, endpointAddress)
             Dim dprihla As DataSet = clientGetList.GetList(zs, crc32, h)
             clientGetList.Close()
             e = 2
@@ -242,10 +240,9 @@ Public Class download
             b.ReceiveTimeout = TimeSpan.FromMinutes(10)
             b.SendTimeout = TimeSpan.FromMinutes(1)
             b.MaxReceivedMessageSize = 5000000
-            Dim basicHttpsBinding As BasicHttpBinding = b
-            basicHttpsBinding.Security.Mode = BasicHttpSecurityMode.Transport
+            b.Security.Mode = BasicHttpSecurityMode.Transport
 
-            Dim clientGetList As ProfDL.vysledky.GetResultClient = New ProfDL.vysledky.GetResultClient(basicHttpsBinding, endpointAddress)
+            Dim clientGetList As ProfDL.vysledky.GetResultClient = New ProfDL.vysledky.GetResultClient(b, endpointAddress)
             Dim dprihla As DataSet = clientGetList.GetListSS(ss, hash, rc, h)
             clientGetList.Close()
             e = 2

@@ -1,4 +1,4 @@
-Imports System.Data.DataSet
+Imports System.Data
 Imports ProfDL.SocialExplorer.IO.FastDBF
 Imports System.ServiceModel
 
